@@ -181,8 +181,8 @@ namespace ApiMethod
             IntPtr hdc = graphic.GetHdc();
             BitmapData srcData = srcBMP.LockBits(new Rectangle(0, 0, srcBMP.Width, srcBMP.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb);
             // The stride includes any row padding, so this counts from the first byte up to the
-            // start of the last pixel, and padding bytes are adjusted along with the colour bytes.
-            int count = srcData.Stride * (srcBMP.Height - 1) + (srcBMP.Width - 1) * 3;
+            // end of the last pixel, and padding bytes are adjusted along with the colour bytes.
+            int count = srcData.Stride * (srcBMP.Height - 1) + srcBMP.Width * 3;
             byte * bytePtr = (byte *)(void *)srcData.Scan0;
             for (int i = 0; i < count; i++)
             {
@@ -211,7 +211,7 @@ namespace ApiMethod
             Graphics graphic = Graphics.FromImage(srcBMP);
             IntPtr hdc = graphic.GetHdc();
             BitmapData srcData = srcBMP.LockBits(new Rectangle(0, 0, srcBMP.Width, srcBMP.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb);
-            int count = srcData.Stride * (srcBMP.Height - 1) + (srcBMP.Width - 1) * 3;
+            int count = srcData.Stride * (srcBMP.Height - 1) + srcBMP.Width * 3;
             byte* bytePtr = (byte*)(void*)srcData.Scan0;
             for (int i = 0; i < count; i++)
                 bytePtr[i] = (byte)(255 - bytePtr[i]);
@@ -245,8 +245,8 @@ namespace ApiMethod
             IntPtr destbits = bmpData.Scan0;
 
             IntPtr srcbits = srcData.Scan0;
-            int destCount = bmpData.Stride * (height - 1) + (width - 1) * 3;
-            int srcCount = srcData.Stride * (srcBMP.Height - 1) + (srcBMP.Width - 1) * 3;
+            int destCount = bmpData.Stride * (height - 1) + width * 3;
+            int srcCount = srcData.Stride * (srcBMP.Height - 1) + srcBMP.Width * 3;
             int index = 0;
             // The blended area is clipped to the background's right and bottom edges. For example,
             // with width 240, a source 100 wide and x 180, only 60 columns are blended.
@@ -276,7 +276,7 @@ namespace ApiMethod
                         // written, so source pixels stay paired with destination pixels in the
                         // same order.
                         index = srcData.Stride * hh + ww * 3;
-                        // Both indexes are checked against the last valid pixel start so that all
+                        // Both indexes are checked against the end of the last pixel so that all
                         // three channel reads and writes stay inside the locked buffers.
                         if (((index + 2) < srcCount) && (destindex + 2) < destCount)
                         {

@@ -120,7 +120,7 @@ namespace ModProComponent
                             string frame = Encoding.ASCII.GetString(Info, 2, iFrameLength - 2);
                             if (int.Parse(frame.Substring(3, 2)) == MESSAGE_BITREAD) //记录为读取线圈状态请求的长度
                             {
-                                m_BitLength.Add(iUid, int.Parse(frame.Substring(9, 4)));
+                                m_BitLength.Add(iUid, int.Parse(frame.Substring(9, 4), System.Globalization.NumberStyles.AllowHexSpecifier));
                             }
 
                             m_modProControl.UartPort.Write(frame);
