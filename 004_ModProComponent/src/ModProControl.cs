@@ -49,7 +49,6 @@ namespace ModProComponent
         private class Request
         {
             public int Uid;
-            public int Function;
             public byte[] Frame;
         }
 
@@ -212,7 +211,6 @@ namespace ModProComponent
             byte hi = 0xff, lo = 0xff;
             Request request = new Request();
             request.Uid = uid;
-            request.Function = function;
             if (IsAscii)
             {
                 StringBuilder hex = new StringBuilder();
