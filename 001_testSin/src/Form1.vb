@@ -59,7 +59,9 @@ Public Class Form1
             For iLoop = 1 To 4
                 ' Each wave is drawn in raw pixels, offset 10 right and 110 down, from the
                 ' previous point to this one.
-                [tO].DrawLine(New Pen(penColor(iLoop - 1), 1), 10 + oldData(0), 110 + oldData(iLoop), 10 + reading(0), 110 + reading(iLoop))
+                Dim pen As New Pen(penColor(iLoop - 1), 1)
+                [tO].DrawLine(pen, 10 + oldData(0), 110 + oldData(iLoop), 10 + reading(0), 110 + reading(iLoop))
+                pen.Dispose()
             Next
 
         End If

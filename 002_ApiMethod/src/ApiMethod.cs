@@ -397,8 +397,7 @@ namespace ApiMethod
             size.cx = GetSystemMetrics(SM_CXSCREEN);
             size.cy = GetSystemMetrics(SM_CYSCREEN);
             bmp = CreateCompatibleBitmap(hdc, size.cx, size.cy);
-            // If the bitmap cannot be created, null is returned. In that case tmp and hdc are not
-            // released here.
+            // If the bitmap cannot be created, tmp and hdc are released and null is returned.
             if (bmp != IntPtr.Zero)
             {
                 IntPtr obj = SelectObject(tmp, bmp);
@@ -415,7 +414,11 @@ namespace ApiMethod
                 return DesktopImage1;
             }
             else
+            {
+                DeleteDC(tmp);
+                ReleaseDC(GetDesktopWindow(), hdc);
                 return null;
+            }
         }
 
 	}//UIMethod Class

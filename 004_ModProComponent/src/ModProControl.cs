@@ -266,7 +266,7 @@ namespace ModProComponent
             if (reply != null)
                 SendToWindow(MESSAGE_FUNCTION_RESPONSE, request.Uid, reply);
             else
-                SendToWindow(MESSAGE_FUNCTION_TIMEOUT, request.Uid, new byte[0]);
+                SendToWindow(MESSAGE_FUNCTION_TIMEOUT, request.Uid, request.Frame); //超时消息带上请求包, 以通过CRC/LRC验证
         }
 
         ////

@@ -17,7 +17,7 @@ namespace ModProComponent
         private const int MESSAGE_FUNCTION_QUERY = 1; //服务端发送的通信数据包
         private const int MESSAGE_FUNCTION_RESPONSE = 2; //服务端接收的通信数据包
         private const int MESSAGE_FUNCTION_TIMEOUT = 3; //服务端通信超时
-        private const int MESSAGE_FUNCTION_MESSAGEERROR = 3; //通信包错误
+        private const int MESSAGE_FUNCTION_MESSAGEERROR = 4; //通信包错误
         private const int MESSAGE_WORDREAD = 3; //3功能码-读寄存器 
         private const int MESSAGE_BITREAD = 1;  //1功能码-读线圈
 
@@ -109,7 +109,7 @@ namespace ModProComponent
                             if (Info[3] == MESSAGE_BITREAD) //记录为读取线圈状态请求的长度
                             {
                                 ushort bitlength = (ushort)((Info[6] << 8) | Info[7]);
-                                m_BitLength.Add(iUid, bitlength);
+                                m_BitLength[iUid] = bitlength;
                             }
 
                             m_modProControl.UartPort.Write(Info, 2, iFrameLength - 2);
@@ -118,9 +118,9 @@ namespace ModProComponent
                                  m_modProControl.EncodingType.ToUpper().CompareTo("ASCII") == 0) //ASCII方式下，发送去除Uid和Function后的数据包
                         {
                             string frame = Encoding.ASCII.GetString(Info, 2, iFrameLength - 2);
-                            if (int.Parse(frame.Substring(3, 2)) == MESSAGE_BITREAD) //记录为读取线圈状态请求的长度
+                            if (int.Parse(frame.Substring(3, 2), System.Globalization.NumberStyles.AllowHexSpecifier) == MESSAGE_BITREAD) //记录为读取线圈状态请求的长度
                             {
-                                m_BitLength.Add(iUid, int.Parse(frame.Substring(9, 4), System.Globalization.NumberStyles.AllowHexSpecifier));
+                                m_BitLength[iUid] = int.Parse(frame.Substring(9, 4), System.Globalization.NumberStyles.AllowHexSpecifier);
                             }
 
                             m_modProControl.UartPort.Write(frame);
@@ -219,7 +219,7 @@ namespace ModProComponent
                         else if (m_modProControl.EncodingType.ToUpper().CompareTo("ASC") == 0 ||
                                  m_modProControl.EncodingType.ToUpper().CompareTo("ASCII") == 0)
                         {
-                            int iFunCode = int.Parse(Encoding.ASCII.GetString(Info, 5, 2));//ASCII记录的功能码
+                            int iFunCode = int.Parse(Encoding.ASCII.GetString(Info, 5, 2), System.Globalization.NumberStyles.AllowHexSpecifier);//ASCII记录的功能码
 
                             string ss = Encoding.ASCII.GetString(Info, 2, iFrameLength - 2);
 

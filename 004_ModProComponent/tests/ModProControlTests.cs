@@ -81,7 +81,7 @@ namespace ModProComponent.Tests
             byte[] bad = (byte[])good.Clone();
             bad[bad.Length - 1] ^= 0xFF;
             Send(window, bad);
-            Assert.Equal(new[] { "error 7", "timeout 7" }, raised);
+            Assert.Equal(new[] { "error 7" }, raised);
 
             raised.Clear();
             Send(window, Response(control, 1, 0x83, 2));
@@ -89,7 +89,13 @@ namespace ModProComponent.Tests
 
             raised.Clear();
             Send(window, 3, 7);
-            Assert.Equal(new[] { "error 7", "timeout 7" }, raised);
+            Assert.Equal(new[] { "error 7" }, raised);
+
+            // An ASCII reply whose function code has a hex letter: write multiple coils (0F).
+            raised.Clear();
+            control.EncodingType = "ASCII";
+            Send(window, new byte[] { 2, 7 }.Concat(Encoding.ASCII.GetBytes(":010F00180008D0\r\n")).ToArray());
+            Assert.Equal(new[] { "data 7" }, raised);
         }
 
         [Theory]
@@ -121,9 +127,11 @@ namespace ModProComponent.Tests
         }
 
         [Theory]
-        [InlineData("RTU", "", 22, 10, new[] { 0x94, 2 })]
-        [InlineData("ASCII", "--ascii", 16, 16, new[] { 0, 0xA5 })]
-        public void AutoBitReadKeepsOnlyTheCoilsAskedFor(string encoding, string options, int start, int count, int[] expected)
+        [InlineData("RTU", "", 22, 10, false, new[] { 0x94, 2 })]
+        [InlineData("ASCII", "--ascii", 16, 16, false, new[] { 0, 0xA5 })]
+        [InlineData("RTU", "", 22, 10, true, new[] { 0x94, 2 })]
+        [InlineData("ASCII", "--ascii", 16, 16, true, new[] { 0, 0xA5 })]
+        public void AutoBitReadKeepsOnlyTheCoilsAskedFor(string encoding, string options, int start, int count, bool serial, int[] expected)
         {
             using (new Plc(options + " --coils 0xA5"))
             {
@@ -131,12 +139,16 @@ namespace ModProComponent.Tests
                 BlockingCollection<int[]> bits = new BlockingCollection<int[]>();
                 control.BitDataReceived += e => bits.Add(Values(e.GetDatas()));
                 control.InitialIzeModProS();
+                control.bUseSerial = serial;
                 control.AutoBitRead(1, 1, start, count);
                 try
                 {
                     int[] read;
-                    Assert.True(bits.TryTake(out read, Wait));
-                    Assert.Equal(expected, read);
+                    for (int poll = 0; poll < 2; poll++)
+                    {
+                        Assert.True(bits.TryTake(out read, Wait));
+                        Assert.Equal(expected, read);
+                    }
                 }
                 finally
                 {
@@ -179,9 +191,10 @@ namespace ModProComponent.Tests
             {
                 ModProControl control = Control("RTU");
                 BlockingCollection<int> timeouts = new BlockingCollection<int>();
-                bool answered = false;
+                bool answered = false, failed = false;
                 control.RecvTimeout += e => timeouts.Add(e.GetUid());
                 control.DataReceived += e => answered = true;
+                control.RecvError += e => failed = true;
                 control.InitialIzeModProS();
                 control.AutoWordRead(1, 2, 28672, 5);
                 try
@@ -190,6 +203,7 @@ namespace ModProComponent.Tests
                     Assert.True(timeouts.TryTake(out uid, Wait));
                     Assert.Equal(1, uid);
                     Assert.False(answered);
+                    Assert.False(failed);
                 }
                 finally
                 {
