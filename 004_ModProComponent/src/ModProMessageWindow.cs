@@ -50,7 +50,7 @@ namespace ModProComponent
                     ////
                     // 获取包长度信息
                     ////
-                    iFrameLength = ((IntPtr)msg.LParam).ToInt32();
+                    iFrameLength = msg.LParam.ToInt32();
 
                     byte[] Info = new byte[iFrameLength];
                     System.Runtime.InteropServices.Marshal.Copy(msg.WParam, Info, 0, iFrameLength);
@@ -58,8 +58,8 @@ namespace ModProComponent
                     ////
                     // 获取Uid和Function
                     ////
-                    iMessageFunction = (int)Info[0];
-                    iUid = (int)Info[1];
+                    iMessageFunction = Info[0];
+                    iUid = Info[1];
 
                     ////
                     // CRC和LRC的验证
@@ -138,9 +138,9 @@ namespace ModProComponent
                             ArrayList resdata = new ArrayList();
                             for (int i = 0; i < Info.Length; i++)
                                 resdata.Add(Info[i]);
-                            ModProEventArgs Millage = new ModProEventArgs(iUid, resdata);
+                            ModProEventArgs args = new ModProEventArgs(iUid, resdata);
 
-                            m_modProControl.InvokeDataRecv(Millage); //引发数据接收事件
+                            m_modProControl.InvokeDataRecv(args); //引发数据接收事件
 
                             //字节计数之后需包含完整的数据区和2字节CRC
                             bool bCountValid = Info.Length > 4 && 5 + Info[4] + 2 <= Info.Length;
@@ -151,8 +151,8 @@ namespace ModProComponent
                             if (!bCountValid)
                             {
                                 m_BitLength.Remove(iUid);
-                                ModProEventArgs Millage_Err = new ModProEventArgs(iUid, false);
-                                m_modProControl.InvokeErrorRecv(Millage_Err);
+                                ModProEventArgs errArgs = new ModProEventArgs(iUid, false);
+                                m_modProControl.InvokeErrorRecv(errArgs);
                             }
                             else if (Info[3] == MESSAGE_BITREAD)
                             {
@@ -164,25 +164,25 @@ namespace ModProComponent
                                     ushort bitlength = ushort.Parse(m_BitLength[iUid].ToString());
                                     m_BitLength.Remove(iUid);
 
-                                    int num = bitlength / 8; //参考线圈长度需要发送的整字节数
-                                    int num2 = bitlength % 8; //取数后剩余的字节数
+                                    int wholeBytes = bitlength / 8; //参考线圈长度需要发送的整字节数
+                                    int restBits = bitlength % 8; //取数后剩余的位数
                                     int pos = 5 + Info[4] - 1;//返回Buf中线圈数据的最后一个字节
-                                    if (num > 0)
+                                    if (wholeBytes > 0)
                                     {
-                                        for (int i = 5; i <= (pos - (num2 == 0 ? 0 : 1)); i++)
+                                        for (int i = 5; i <= (pos - (restBits == 0 ? 0 : 1)); i++)
                                         {
                                             bitdata.Add(Info[i]);
                                         }
                                     }
-                                    switch (num2)
+                                    switch (restBits)
                                     {
-                                        case 1: { bitdata.Add((int)(Info[pos] & 0x01)); break; }
-                                        case 2: { bitdata.Add((int)(Info[pos] & 0x03)); break; }
-                                        case 3: { bitdata.Add((int)(Info[pos] & 0x07)); break; }
-                                        case 4: { bitdata.Add((int)(Info[pos] & 0x0F)); break; }
-                                        case 5: { bitdata.Add((int)(Info[pos] & 0x1F)); break; }
-                                        case 6: { bitdata.Add((int)(Info[pos] & 0x3F)); break; }
-                                        case 7: { bitdata.Add((int)(Info[pos] & 0x7F)); break; }
+                                        case 1: { bitdata.Add(Info[pos] & 0x01); break; }
+                                        case 2: { bitdata.Add(Info[pos] & 0x03); break; }
+                                        case 3: { bitdata.Add(Info[pos] & 0x07); break; }
+                                        case 4: { bitdata.Add(Info[pos] & 0x0F); break; }
+                                        case 5: { bitdata.Add(Info[pos] & 0x1F); break; }
+                                        case 6: { bitdata.Add(Info[pos] & 0x3F); break; }
+                                        case 7: { bitdata.Add(Info[pos] & 0x7F); break; }
                                     }
                                 }
                                 else //通过串口与EK230D设备通信，直接获取线圈数据包
@@ -193,8 +193,8 @@ namespace ModProComponent
                                     }
                                 }
 
-                                ModProEventArgs Millage_Bit = new ModProEventArgs(iUid, bitdata);
-                                m_modProControl.InvokeBitDataRecv(Millage_Bit); //引发线圈数据接收事件
+                                ModProEventArgs bitArgs = new ModProEventArgs(iUid, bitdata);
+                                m_modProControl.InvokeBitDataRecv(bitArgs); //引发线圈数据接收事件
                             }
                             ////
                             // 收到功能码为0x03、0x04的读取寄存器内容的Response
@@ -208,8 +208,8 @@ namespace ModProComponent
                                     worddata.Add((ushort)((Info[i] << 8) | Info[i + 1]));
                                 }
 
-                                ModProEventArgs Millage_Word = new ModProEventArgs(iUid, worddata);
-                                m_modProControl.InvokeWordDataRecv(Millage_Word); //引发寄存器数据接收事件
+                                ModProEventArgs wordArgs = new ModProEventArgs(iUid, worddata);
+                                m_modProControl.InvokeWordDataRecv(wordArgs); //引发寄存器数据接收事件
                             }
                         }
 
@@ -221,23 +221,23 @@ namespace ModProComponent
                         {
                             int iFunCode = int.Parse(Encoding.ASCII.GetString(Info, 5, 2), System.Globalization.NumberStyles.AllowHexSpecifier);//ASCII记录的功能码
 
-                            string ss = Encoding.ASCII.GetString(Info, 2, iFrameLength - 2);
+                            string frame = Encoding.ASCII.GetString(Info, 2, iFrameLength - 2);
 
                             //复制响应数据包到引发事件的参数中(包含Function和Uid)
                             byte[] Ascresdata = new byte[(iFrameLength - 3) / 2 + 1];
 
                             int u = 2;
                             Ascresdata[0] = (byte)iMessageFunction; Ascresdata[1] = (byte)iUid;
-                            for (int i = 1; i < ss.Length - 2; i = i + 2)
+                            for (int i = 1; i < frame.Length - 2; i = i + 2)
                             {
-                                Ascresdata[u++] = byte.Parse(ss.Substring(i, 2), System.Globalization.NumberStyles.AllowHexSpecifier);
+                                Ascresdata[u++] = byte.Parse(frame.Substring(i, 2), System.Globalization.NumberStyles.AllowHexSpecifier);
                             }
 
-                            ArrayList tmpresdata = new ArrayList();
+                            ArrayList resdata = new ArrayList();
                             for (int i = 0; i < Ascresdata.Length; i++)
-                                tmpresdata.Add(Ascresdata[i]);
-                            ModProEventArgs Millage = new ModProEventArgs(iUid, tmpresdata);
-                            m_modProControl.InvokeDataRecv(Millage);
+                                resdata.Add(Ascresdata[i]);
+                            ModProEventArgs args = new ModProEventArgs(iUid, resdata);
+                            m_modProControl.InvokeDataRecv(args);
 
                             //字节计数之后需包含完整的数据区和1字节LRC
                             bool bAscCountValid = Ascresdata.Length > 4 && 5 + Ascresdata[4] + 1 <= Ascresdata.Length;
@@ -245,8 +245,8 @@ namespace ModProComponent
                             if (!bAscCountValid)
                             {
                                 m_BitLength.Remove(iUid);
-                                ModProEventArgs Millage_Err = new ModProEventArgs(iUid, false);
-                                m_modProControl.InvokeErrorRecv(Millage_Err);
+                                ModProEventArgs errArgs = new ModProEventArgs(iUid, false);
+                                m_modProControl.InvokeErrorRecv(errArgs);
                             }
 
                             ////////
@@ -261,26 +261,26 @@ namespace ModProComponent
                                     ushort bitlength = ushort.Parse(m_BitLength[iUid].ToString());
                                     m_BitLength.Remove(iUid);
 
-                                    int num = bitlength / 8;//参考线圈长度需要发送的整字节数
-                                    int num2 = bitlength % 8; //取数后剩余的字节数
+                                    int wholeBytes = bitlength / 8;//参考线圈长度需要发送的整字节数
+                                    int restBits = bitlength % 8; //取数后剩余的位数
                                     int pos = 5 + Ascresdata[4] - 1;//返回Buf中线圈数据的最后一个字节
-                                    if (num > 0)
+                                    if (wholeBytes > 0)
                                     {
-                                        for (int i = 5; i <= (pos - (num2 == 0 ? 0 : 1)); i++)
+                                        for (int i = 5; i <= (pos - (restBits == 0 ? 0 : 1)); i++)
                                         {
                                             bitdata.Add(Ascresdata[i]);
                                         }
                                     }
 
-                                    switch (num2)
+                                    switch (restBits)
                                     {
-                                        case 1: { bitdata.Add((int)(Ascresdata[pos] & 0x01)); break; }
-                                        case 2: { bitdata.Add((int)(Ascresdata[pos] & 0x03)); break; }
-                                        case 3: { bitdata.Add((int)(Ascresdata[pos] & 0x07)); break; }
-                                        case 4: { bitdata.Add((int)(Ascresdata[pos] & 0x0F)); break; }
-                                        case 5: { bitdata.Add((int)(Ascresdata[pos] & 0x1F)); break; }
-                                        case 6: { bitdata.Add((int)(Ascresdata[pos] & 0x3F)); break; }
-                                        case 7: { bitdata.Add((int)(Ascresdata[pos] & 0x7F)); break; }
+                                        case 1: { bitdata.Add(Ascresdata[pos] & 0x01); break; }
+                                        case 2: { bitdata.Add(Ascresdata[pos] & 0x03); break; }
+                                        case 3: { bitdata.Add(Ascresdata[pos] & 0x07); break; }
+                                        case 4: { bitdata.Add(Ascresdata[pos] & 0x0F); break; }
+                                        case 5: { bitdata.Add(Ascresdata[pos] & 0x1F); break; }
+                                        case 6: { bitdata.Add(Ascresdata[pos] & 0x3F); break; }
+                                        case 7: { bitdata.Add(Ascresdata[pos] & 0x7F); break; }
                                     }
                                 }
                                 else //通过串口与EK230D设备通信，直接获取线圈数据包
@@ -289,8 +289,8 @@ namespace ModProComponent
                                         bitdata.Add(Ascresdata[i]);
                                 }
 
-                                ModProEventArgs Millage_Bit = new ModProEventArgs(iUid, bitdata);
-                                m_modProControl.InvokeBitDataRecv(Millage_Bit);
+                                ModProEventArgs bitArgs = new ModProEventArgs(iUid, bitdata);
+                                m_modProControl.InvokeBitDataRecv(bitArgs);
                             }
 
                             ////////
@@ -304,21 +304,21 @@ namespace ModProComponent
                                     worddata.Add((ushort)((Ascresdata[i] << 8) | Ascresdata[i + 1]));
                                 }
 
-                                ModProEventArgs Millage_Word = new ModProEventArgs(iUid, worddata);
-                                m_modProControl.InvokeWordDataRecv(Millage_Word);
+                                ModProEventArgs wordArgs = new ModProEventArgs(iUid, worddata);
+                                m_modProControl.InvokeWordDataRecv(wordArgs);
                             }
                         }
                     }
                     else if (iMessageFunction == MESSAGE_FUNCTION_MESSAGEERROR) //数据包错误
                     {
-                        ModProEventArgs Millage = new ModProEventArgs(iUid, false);
-                        m_modProControl.InvokeErrorRecv(Millage);
+                        ModProEventArgs args = new ModProEventArgs(iUid, false);
+                        m_modProControl.InvokeErrorRecv(args);
                     }
 
                     if (iMessageFunction == MESSAGE_FUNCTION_TIMEOUT)
                     {
-                        ModProEventArgs Millage = new ModProEventArgs(iUid, false); //以报文错误回复
-                        m_modProControl.InvokeTimeoutRecv(Millage);
+                        ModProEventArgs args = new ModProEventArgs(iUid, false); //以报文错误回复
+                        m_modProControl.InvokeTimeoutRecv(args);
                         m_BitLength.Remove(iUid);
                     }
                     break;
