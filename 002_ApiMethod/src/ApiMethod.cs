@@ -118,7 +118,7 @@ namespace ApiMethod
         private static extern IntPtr DeleteDC(IntPtr hDc);
 
         [DllImport("coredll.dll")]
-        private static extern IntPtr DeleteObject(IntPtr hDc);
+        private static extern IntPtr DeleteObject(IntPtr hObject);
 
         [DllImport("coredll.dll")]
         private static extern bool BitBlt(IntPtr hdcDest, int xDest, int yDest, int wDest, int hDest, IntPtr hdcSource, int xSrc, int ySrc, int RasterOp);
@@ -139,7 +139,7 @@ namespace ApiMethod
         private static extern IntPtr GetDC(IntPtr ptr);
 
         [DllImport("coredll.dll")]
-        private static extern Int32 GetSystemMetrics(Int32 abc);
+        private static extern Int32 GetSystemMetrics(Int32 nIndex);
 
         [DllImport("coredll.dll")]
         private static extern IntPtr GetWindowDC(Int32 ptr);
@@ -183,7 +183,7 @@ namespace ApiMethod
             // The stride includes any row padding, so this counts from the first byte up to the
             // end of the last pixel, and padding bytes are adjusted along with the colour bytes.
             int count = srcData.Stride * (srcBMP.Height - 1) + srcBMP.Width * 3;
-            byte * bytePtr = (byte *)(void *)srcData.Scan0;
+            byte * bytePtr = (byte *)srcData.Scan0;
             for (int i = 0; i < count; i++)
             {
                 // Each colour channel is shifted by lum and clamped to 0..255; for example, 250 +
@@ -212,7 +212,7 @@ namespace ApiMethod
             IntPtr hdc = graphic.GetHdc();
             BitmapData srcData = srcBMP.LockBits(new Rectangle(0, 0, srcBMP.Width, srcBMP.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb);
             int count = srcData.Stride * (srcBMP.Height - 1) + srcBMP.Width * 3;
-            byte* bytePtr = (byte*)(void*)srcData.Scan0;
+            byte* bytePtr = (byte*)srcData.Scan0;
             for (int i = 0; i < count; i++)
                 bytePtr[i] = (byte)(255 - bytePtr[i]);
 
@@ -242,9 +242,6 @@ namespace ApiMethod
             BitmapData bmpData = bmp.LockBits(new Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb);
             BitmapData srcData = srcBMP.LockBits(new Rectangle(0, 0, srcBMP.Width, srcBMP.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb);
 
-            IntPtr destbits = bmpData.Scan0;
-
-            IntPtr srcbits = srcData.Scan0;
             int destCount = bmpData.Stride * (height - 1) + width * 3;
             int srcCount = srcData.Stride * (srcBMP.Height - 1) + srcBMP.Width * 3;
             int index = 0;
@@ -255,13 +252,12 @@ namespace ApiMethod
             int ww = 0;
             int hh = 0;
             int destindex;
-            int srcnindex;
             int color, srcColor;
             double scale;
             int tmpColor;
 
-            byte* ptr3 = (byte*)(void*)destbits;
-            byte* ptr2 = (byte*)(void*)srcbits;
+            byte* destPtr = (byte*)bmpData.Scan0;
+            byte* srcPtr = (byte*)srcData.Scan0;
 
             // alpha is a percentage from 0 (background only) to 100 (source only). Outside that
             // range nothing is blended, but the captured background is still drawn back.
@@ -282,15 +278,15 @@ namespace ApiMethod
                         {
                             for (int k = 0; k < 3; k++)
                             {
-                                color = ptr3[destindex + k];
-                                srcColor = ptr2[index + k];
+                                color = destPtr[destindex + k];
+                                srcColor = srcPtr[index + k];
                                 scale = alpha * 0.01;
                                 // This is a linear blend per channel. For example, alpha 30 with
                                 // source 200 and background 100 gives 0.3 * 200 + 0.7 * 100 = 130.
                                 tmpColor = (byte)((scale) * srcColor + (1 - scale) * color);
                                 tmpColor = (tmpColor > 255) ? 255 : tmpColor;
                                 tmpColor = (tmpColor < 0) ? 0 : tmpColor;
-                                ptr3[destindex + k] = (byte)tmpColor;
+                                destPtr[destindex + k] = (byte)tmpColor;
                             }
 
                             ww++;
@@ -331,9 +327,9 @@ namespace ApiMethod
 
             // This is a 1-bit mask the size of the destination area. It is created by the call, so
             // it must be deleted once it has been deselected.
-            IntPtr bitmap1 = CreateBitmap(width, height, 1, 1, default(IntPtr));
+            IntPtr maskBitmap = CreateBitmap(width, height, 1, 1, default(IntPtr));
             IntPtr memDC = CreateCompatibleDC(destDC);
-            IntPtr tmp = SelectObject(memDC, bitmap1);
+            IntPtr oldBitmap = SelectObject(memDC, maskBitmap);
             // In a colour-to-monochrome copy, source pixels equal to the background colour become
             // 1 (white) and all others become 0. This turns the key colour into the transparent
             // part of the mask.
@@ -352,11 +348,11 @@ namespace ApiMethod
 
             // The original bitmap is selected back into memDC before the mask is deleted, because
             // a bitmap cannot be deleted while it is selected into a DC.
-            SelectObject(memDC, tmp);
+            SelectObject(memDC, oldBitmap);
             SetBkColor(destDC, (int)backColor);
             SetTextColor(destDC, (int)textColor);
 
-            DeleteObject(bitmap1);
+            DeleteObject(maskBitmap);
             DeleteDC(memDC);
             graphic.ReleaseHdc(srcDC);
             graphic.Dispose();
@@ -388,34 +384,34 @@ namespace ApiMethod
         public Bitmap GetDesktopImage()
         {
             IntPtr bmp;
-            Bitmap DesktopImage1 = null;
+            Bitmap desktopImage = null;
             SIZE size;
             // The whole screen is read through the desktop window's DC, using the sizes from
             // GetSystemMetrics.
             IntPtr hdc = GetDC(GetDesktopWindow());
-            IntPtr tmp = CreateCompatibleDC(hdc);
+            IntPtr memDC = CreateCompatibleDC(hdc);
             size.cx = GetSystemMetrics(SM_CXSCREEN);
             size.cy = GetSystemMetrics(SM_CYSCREEN);
             bmp = CreateCompatibleBitmap(hdc, size.cx, size.cy);
-            // If the bitmap cannot be created, tmp and hdc are released and null is returned.
+            // If the bitmap cannot be created, memDC and hdc are released and null is returned.
             if (bmp != IntPtr.Zero)
             {
-                IntPtr obj = SelectObject(tmp, bmp);
-                BitBlt(tmp, 0, 0, size.cx, size.cy, hdc, 0, 0, RasterOperation.SRCCOPY);
+                IntPtr oldBitmap = SelectObject(memDC, bmp);
+                BitBlt(memDC, 0, 0, size.cx, size.cy, hdc, 0, 0, RasterOperation.SRCCOPY);
                 // The bitmap is deselected before the DC is deleted and before the GDI+ image is
                 // made from it.
-                SelectObject(tmp, obj);
-                DeleteDC(tmp);
+                SelectObject(memDC, oldBitmap);
+                DeleteDC(memDC);
                 ReleaseDC(GetDesktopWindow(), hdc);
                 // Image.FromHbitmap copies the pixels into a managed bitmap, so the GDI bitmap can
                 // be deleted straight away.
-                DesktopImage1 = Image.FromHbitmap(bmp);
+                desktopImage = Image.FromHbitmap(bmp);
                 DeleteObject(bmp);
-                return DesktopImage1;
+                return desktopImage;
             }
             else
             {
-                DeleteDC(tmp);
+                DeleteDC(memDC);
                 ReleaseDC(GetDesktopWindow(), hdc);
                 return null;
             }
