@@ -1,6 +1,6 @@
 Public Class Form1
 
-    Private fFlag As Boolean = True
+    Private newSweep As Boolean = True
     Private oldData(5) As Integer
 
     Public Shared Sub Main()
@@ -11,7 +11,7 @@ Public Class Form1
     Private Sub ModProControl1_WordDataReceived(ByVal e As ModProComponent.ModProEventArgs) Handles ModProControl1.WordDataReceived
 
         ' Lines drawn here are not repainted, so Invalidate erases them.
-        Dim [tO] As Graphics = Me.CreateGraphics()
+        Dim graphic As Graphics = Me.CreateGraphics()
 
         Dim ListData As Collections.ArrayList = e.GetDatas()
 
@@ -19,10 +19,10 @@ Public Class Form1
         Dim iLoop As Integer
 
         For iLoop = 0 To 4
-            Dim var As Integer = Convert.ToInt32(ListData(iLoop))
+            Dim word As Integer = Convert.ToInt32(ListData(iLoop))
             ' Turns the raw 16-bit word into a signed value, e.g. 65535 becomes -1 and 32768
             ' becomes -32768.
-            reading(iLoop) = CInt(IIf(var > 32767, var - 65536, var))
+            reading(iLoop) = CInt(IIf(word > 32767, word - 65536, word))
         Next
 
 
@@ -32,13 +32,13 @@ Public Class Form1
         Label3.Text = "Sin2 : " + reading(3).ToString
         Label4.Text = "Cos2 : " + reading(4).ToString
 
-        If fFlag = True Then
+        If newSweep = True Then
 
             For iLoop = 0 To 4
                 oldData(iLoop) = reading(iLoop)
             Next
 
-            fFlag = False
+            newSweep = False
             Me.Invalidate()
         End If
 
@@ -47,7 +47,7 @@ Public Class Form1
         If oldData(0) > reading(0) Then
 
             Me.Invalidate()
-            fFlag = True
+            newSweep = True
 
         Else
             Dim penColor(3) As Color
@@ -60,7 +60,7 @@ Public Class Form1
                 ' Each wave is drawn in raw pixels, offset 10 right and 110 down, from the
                 ' previous point to this one.
                 Dim pen As New Pen(penColor(iLoop - 1), 1)
-                [tO].DrawLine(pen, 10 + oldData(0), 110 + oldData(iLoop), 10 + reading(0), 110 + reading(iLoop))
+                graphic.DrawLine(pen, 10 + oldData(0), 110 + oldData(iLoop), 10 + reading(0), 110 + reading(iLoop))
                 pen.Dispose()
             Next
 
@@ -71,7 +71,7 @@ Public Class Form1
             oldData(iLoop) = reading(iLoop)
         Next
 
-        [tO].Dispose()
+        graphic.Dispose()
     End Sub
 
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
