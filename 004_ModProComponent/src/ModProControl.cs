@@ -23,10 +23,6 @@ namespace ModProComponent
     /// </summary>
     public class ModProControl : Component
     {
-        private const int MESSAGE_FUNCTION_QUERY = 1; //发送的通信数据包
-        private const int MESSAGE_FUNCTION_RESPONSE = 2; //接收的通信数据包
-        private const int MESSAGE_FUNCTION_TIMEOUT = 3; //通信超时
-
         private string ports = "COM1"; //串口名称
         private int queryInterval = 20; //两次请求之间的间隔(ms)
         private int timeout = 500; //等待响应的时间(ms)
@@ -110,7 +106,7 @@ namespace ModProComponent
         public void AutoWordRead(int uid, int slave, int start, int count)
         {
             lock (m_AutoRequests)
-                m_AutoRequests.Add(BuildRequest(uid, slave, 3, start, count));
+                m_AutoRequests.Add(BuildRequest(uid, slave, ModProMessageWindow.MESSAGE_WORDREAD, start, count));
         }
 
         /// <summary>
@@ -119,7 +115,7 @@ namespace ModProComponent
         public void AutoBitRead(int uid, int slave, int start, int count)
         {
             lock (m_AutoRequests)
-                m_AutoRequests.Add(BuildRequest(uid, slave, 1, start, count));
+                m_AutoRequests.Add(BuildRequest(uid, slave, ModProMessageWindow.MESSAGE_BITREAD, start, count));
         }
 
         /// <summary>
@@ -261,12 +257,12 @@ namespace ModProComponent
         private void Query(Request request)
         {
             UartPort.DiscardInBuffer();
-            SendToWindow(MESSAGE_FUNCTION_QUERY, request.Uid, request.Frame);
+            SendToWindow(ModProMessageWindow.MESSAGE_FUNCTION_QUERY, request.Uid, request.Frame);
             byte[] reply = ReadReply();
             if (reply != null)
-                SendToWindow(MESSAGE_FUNCTION_RESPONSE, request.Uid, reply);
+                SendToWindow(ModProMessageWindow.MESSAGE_FUNCTION_RESPONSE, request.Uid, reply);
             else
-                SendToWindow(MESSAGE_FUNCTION_TIMEOUT, request.Uid, request.Frame); //超时消息带上请求包, 以通过CRC/LRC验证
+                SendToWindow(ModProMessageWindow.MESSAGE_FUNCTION_TIMEOUT, request.Uid, request.Frame); //超时消息带上请求包, 以通过CRC/LRC验证
         }
 
         ////

@@ -14,12 +14,12 @@ namespace ModProComponent
         // WinCE端时，数据通信的窗口消息和消息识别定义
         ////
         public const int WM_MODPRO_MSG = 0x400 + 1; //自定义数据通信窗口消息
-        private const int MESSAGE_FUNCTION_QUERY = 1; //服务端发送的通信数据包
-        private const int MESSAGE_FUNCTION_RESPONSE = 2; //服务端接收的通信数据包
-        private const int MESSAGE_FUNCTION_TIMEOUT = 3; //服务端通信超时
+        internal const int MESSAGE_FUNCTION_QUERY = 1; //服务端发送的通信数据包
+        internal const int MESSAGE_FUNCTION_RESPONSE = 2; //服务端接收的通信数据包
+        internal const int MESSAGE_FUNCTION_TIMEOUT = 3; //服务端通信超时
         private const int MESSAGE_FUNCTION_MESSAGEERROR = 4; //通信包错误
-        private const int MESSAGE_WORDREAD = 3; //3功能码-读寄存器 
-        private const int MESSAGE_BITREAD = 1;  //1功能码-读线圈
+        internal const int MESSAGE_WORDREAD = 3; //3功能码-读寄存器 
+        internal const int MESSAGE_BITREAD = 1;  //1功能码-读线圈
 
         public ModProControl m_modProControl; //WinCE端的ModProControl
         public Hashtable m_BitLength; //记录服务端通信请求的线圈数量
